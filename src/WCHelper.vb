@@ -12,6 +12,11 @@ Public Class WCHelper
     Shared lockException As New Object
     Public Shared ReadOnly Property ExceptionFolder() As String
         Get
+            If mExceptionFolder = "" Then
+                mExceptionFolder = AppFolder + "\Exception"
+                Directory.CreateDirectory(mExceptionFolder)
+            End If
+            Return mExceptionFolder
         End Get
     End Property
     ''' <summary>
@@ -31,8 +36,16 @@ Public Class WCHelper
     End Sub
 
     Public Shared Sub WaitSeconds(ByVal timer As Double)
+        Dim endTime As DateTime = DateTime.Now.AddSeconds(timer)
+        Do While DateTime.Now < endTime
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop
     End Sub
     Public Shared Sub LogException(ByVal strText As String, ByVal funcTitle As String)
+        SyncLock lockException
+            File.AppendAllText(ExceptionFolder + "\Exception.log", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + vbTab + funcTitle + vbTab + strText + vbCrLf)
+        End SyncLock
     End Sub
     Public Shared Function IsTestMode() As Boolean
         Return True
@@ -42,11 +55,20 @@ Public Class WCHelper
     End Function
     Shared lockerObj As New Object
     Public Shared Sub Log(ByVal text As String)
+        SyncLock lockerObj
+            File.AppendAllText(AppFolder + "\Log.txt", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + vbTab + text + vbCrLf)
+        End SyncLock
     End Sub
     Shared mLstIllegalASCII As List(Of Char) = Nothing
 
     Public Shared ReadOnly Property LstIllegalASCII() As List(Of Char)
         Get
+            If mLstIllegalASCII Is Nothing Then
+                mLstIllegalASCII = New List(Of Char)
+                For i As Integer = 0 To 31
+                    If i <> 9 AndAlso i <> 10 AndAlso i <> 13 Then mLstIllegalASCII.Add(Chr(i))
+                Next
+            End If
             Return mLstIllegalASCII
         End Get
     End Property

@@ -32,4 +32,62 @@ Partial Public Class WeChatHelperMain
     Private mICloverProcFormHandle As Integer
 
     Private ia As Integer
+
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub WCH_record_callback_t(ByVal text As String)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub WCH_progress_callback_t(ByVal percent As Integer)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub WCH_err_callback_t(ByVal text As String)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub recovery_err_result_callback_t(ByVal text As String)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub QQrecovery_result_callback_t_b(ByVal text As String)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub QQrecovery_progress_callback_t(ByVal percent As Integer)
+
+    <StructLayout(LayoutKind.Sequential)> _
+    Public Structure COPYDATASTRUCT
+        Public dwData As Integer
+        Public cbData As Integer
+        <MarshalAs(UnmanagedType.LPStr)> Public lpData As String
+    End Structure
+
+    ''' <summary>
+    ''' Arguments: the parent window's handle, then the library's command line, or "qq" and a database folder.
+    ''' </summary>
+    Private Sub WeChatHelperMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        Try
+            Dim args = My.Application.CommandLineArgs
+            mICloverProcFormHandle = CInt(args(0))
+            If args(1) = "qq" Then
+                WCHelper.Log("qqTableRecovery: " & qqTableRecovery(args(2), AddressOf OnErr, AddressOf OnRecord, AddressOf OnProgress))
+            Else
+                mFindDataRecord = AddressOf OnRecord
+                mFindDataProgress = AddressOf OnProgress
+                mFindDataErr = AddressOf OnErr
+                WCHelper.Log("FindWeChatDataNative: " & FindWeChatDataNative(args(1), mFindDataRecord, mFindDataProgress, mFindDataErr))
+            End If
+        Catch ex As Exception
+            WCHelper.LogException(ex.ToString(), "WeChatHelperMain_Load")
+        End Try
+        Me.Close()
+    End Sub
+
+    Private Sub OnRecord(ByVal text As String)
+        SendToParent(1, text)
+    End Sub
+
+    Private Sub OnProgress(ByVal percent As Integer)
+        SendToParent(2, percent.ToString())
+    End Sub
+
+    Private Sub OnErr(ByVal text As String)
+        SendToParent(3, text)
+    End Sub
+
+    ''' <summary>
+    ''' Hands a callback on to the parent window as WM_COPYDATA; cbData counts the closing zero.
+    ''' </summary>
+    Private Sub SendToParent(ByVal kind As Integer, ByVal text As String)
+        Dim data As COPYDATASTRUCT
+        data.dwData = kind
+        data.cbData = System.Text.Encoding.Default.GetByteCount(text) + 1
+        data.lpData = text
+        SendMessage(mICloverProcFormHandle, &H4A, Me.Handle.ToInt32(), data)
+    End Sub
 End Class

@@ -11,9 +11,8 @@ Public Class HelperTests
         info.UseShellExecute = False
         info.RedirectStandardOutput = True
         Using p As Process = Process.Start(info)
-            Dim output As String = p.StandardOutput.ReadToEnd()
             Assert.True(p.WaitForExit(60000))
-            Return output
+            Return p.StandardOutput.ReadToEnd()
         End Using
     End Function
 

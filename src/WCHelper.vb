@@ -26,11 +26,11 @@ Public Class WCHelper
     Shared Sub New()
         ' The trailing backslash is trimmed so callers can append "\name", e.g. "C:\App\"
         ' becomes "C:\App".
-        mAppFolder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c) + ""
+        mAppFolder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd("\"c)
         If Not Directory.Exists(mAppFolder) Then
-            mAppFolder = Application.StartupPath().TrimEnd("\"c) + ""
+            mAppFolder = Application.StartupPath().TrimEnd("\"c)
             If Not Directory.Exists(mAppFolder) Then
-                mAppFolder = Environment.CurrentDirectory.TrimEnd("\"c) + ""
+                mAppFolder = Environment.CurrentDirectory.TrimEnd("\"c)
             End If
         End If
     End Sub

@@ -10,7 +10,7 @@ Partial Public Class WeChatHelperMain
     ''' Cdecl must match the native export, and strings go out as ANSI.
     ''' </summary>
     <DllImport("qqsqlre.dll", EntryPoint:="qqTableRecovery", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.Cdecl)> _
-    Private Shared Function qqTableRecovery(ByVal dbDir As String, ByVal err As WeChatHelperMain.recovery_err_result_callback_t, ByVal result As WeChatHelperMain.QQrecovery_result_callback_t_b, ByVal progress As WeChatHelperMain.QQrecovery_progress_callback_t) As Integer
+    Private Shared Function qqTableRecovery(ByVal dbDir As String, ByVal err As WeChatHelperMain.recovery_err_result_callback_t, ByVal result As WeChatHelperMain.QQrecovery_result_callback_t, ByVal progress As WeChatHelperMain.QQrecovery_progress_callback_t) As Integer
     End Function
     ''' <summary>
     ''' lParam is ByRef so the target window receives a pointer to the structure.
@@ -37,7 +37,7 @@ Partial Public Class WeChatHelperMain
     <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub WCH_progress_callback_t(ByVal percent As Integer)
     <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub WCH_err_callback_t(ByVal text As String)
     <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub recovery_err_result_callback_t(ByVal text As String)
-    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub QQrecovery_result_callback_t_b(ByVal text As String)
+    <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub QQrecovery_result_callback_t(ByVal text As String)
     <UnmanagedFunctionPointer(CallingConvention.Cdecl)> Public Delegate Sub QQrecovery_progress_callback_t(ByVal percent As Integer)
 
     <StructLayout(LayoutKind.Sequential)> _
